@@ -16,6 +16,10 @@ Private progressStatus As IProgress(Of String)
 ''' A new source is created for every operation, and Cancelar always cancels the most recent one.
 ''' </summary>
 Private cts As System.Threading.CancellationTokenSource
+''' <summary>
+''' Mono raises Load again when ShowInTaskbar recreates the handle; Load's body runs once per form.
+''' </summary>
+Private loaded As Boolean
 
 <DllImport("kernel32.dll", EntryPoint:="AttachConsole", CharSet:=CharSet.Auto, SetLastError:=True)> _
 Private Shared Function AttachConsole(ByVal processId As Integer) As Boolean
@@ -67,6 +71,8 @@ Private Sub RichTextBox1_LinkClicked(sender As Object, e As LinkClickedEventArgs
 End Sub
 
 Private Sub FormMain_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    If loaded Then Exit Sub
+    loaded = True
     ' Asegurar carpeta de salida válida
     Dim outDir As String = My.Settings.OutDir
     If String.IsNullOrWhiteSpace(outDir) Then
