@@ -470,7 +470,8 @@ Friend Module Splitter
                     Dim accum As Long = 0
                     ' This maps the .joined length to a part and an offset. With parts of 100, 100
                     ' and 50 bytes and 150 bytes already joined, the join resumes in part index 1
-                    ' at offset 50.
+                    ' at offset 50. When all bytes are already joined, no part is left to append.
+                    resumeFromPart = partFiles.Length
                     For i As Integer = 0 To partFiles.Length - 1
                         Dim thisSz As Long = Long.Parse(partLines(i).Split("|"c)(2))
                         If accum + thisSz > joinedExistingLen Then

@@ -75,6 +75,18 @@ Public Class SplitterTests
         Assert.Equal(data, File.ReadAllBytes(outPath))
     End Function
 
+    ' A leftover .joined file, cut midway or already whole, is taken up where it stopped.
+    <Theory>
+    <InlineData(1500)>
+    <InlineData(3500)>
+    Public Async Function JoinResumesFromALeftoverJoinedFile(leftover As Integer) As Task
+        Await WInHacha.Splitter.PartirArchivoAsync(src, 1000, partsDir, "")
+        File.WriteAllBytes(Path.Combine(partsDir, "data.bin.joined"), data.Take(leftover).ToArray())
+
+        Dim outPath = Await WInHacha.Splitter.UnirArchivosAsync(Path.Combine(partsDir, "data.bin.manifest"))
+        Assert.Equal(data, File.ReadAllBytes(outPath))
+    End Function
+
     <Theory>
     <InlineData("damaged", "Hash inválido en data.bin.part002")>
     <InlineData("missing", "Falta la parte: data.bin.part002")>
