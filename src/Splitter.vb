@@ -269,7 +269,7 @@ Friend Module Splitter
                         End Using
 
                         ' Escribir PART al manifest
-                        manifest.WriteLine("PART:" & Path.GetFileName(outPath) & "|" & ToHex(CType(hPart.Hash, Byte())) & "|" & partSize.ToString())
+                        manifest.WriteLine("PART:" & Path.GetFileName(outPath) & "|" & ToHex(hPart.Hash) & "|" & partSize.ToString())
                         ' Flushing after each PART line lets the part count survive an
                         ' interruption.
                         manifest.Flush()
@@ -524,7 +524,7 @@ Friend Module Splitter
                             End While
                             partHasher.TransformFinalBlock(New Byte() {}, 0, 0)
                         End Using
-                        If ToHex(CType(partHasher.Hash, Byte())) <> pHashExp Then
+                        If ToHex(partHasher.Hash) <> pHashExp Then
                             Throw New Exception("Hash inválido en " & Path.GetFileName(partFiles(i)))
                         End If
                     End Using
@@ -574,7 +574,7 @@ Friend Module Splitter
 
             ' Hashes are compared as lowercase hex strings. On a mismatch, the exception leaves
             ' the .joined file on disk.
-            If ToHex(CType(hFile.Hash, Byte())) <> expectedHash Then
+            If ToHex(hFile.Hash) <> expectedHash Then
                 Throw New Exception("Hash global no coincide. Archivo corrupto.")
             End If
 
