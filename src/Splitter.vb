@@ -191,7 +191,6 @@ Friend Module Splitter
 
                 Dim sw As Stopwatch = Stopwatch.StartNew()
                 Dim totalSent As Long = 0
-                Dim lastWritten As Long = resumeOffset
 
                 While fs.Position < totalSize
                     ct.ThrowIfCancellationRequested()
@@ -221,7 +220,6 @@ Friend Module Splitter
                                         hFile.TransformBlock(buffer, 0, n, Nothing, 0)
                                         Await gz.WriteAsync(buffer, 0, n, ct).ConfigureAwait(False)
                                         bytesForPart -= n
-                                        lastWritten += n
                                         totalSent += n
                                         ' Progress is based on the source position, so it stays
                                         ' correct on resume.
@@ -238,7 +236,6 @@ Friend Module Splitter
                                     hFile.TransformBlock(buffer, 0, n, Nothing, 0)
                                     Await outFs.WriteAsync(buffer, 0, n, ct).ConfigureAwait(False)
                                     bytesForPart -= n
-                                    lastWritten += n
                                     totalSent += n
                                     progress?.Report(CInt(Math.Min(100, (fs.Position * 100.0) / Math.Max(1L, totalSize))))
                                     Await ThrottleDelayAsync(totalSent, throttleBytesPerSec, sw, ct).ConfigureAwait(False)
