@@ -116,7 +116,7 @@ Friend Module Splitter
         Dim manifestPath = Path.Combine(outDir, Path.GetFileName(src) & ".manifest.partial")
         Dim finalManifest = Path.Combine(outDir, Path.GetFileName(src) & ".manifest")
 
-        ' ¿El manifiesto indica que el dueño es comprimido? (si reanumos con otra opción, manda lo del manifiesto)
+        ' ¿El manifiesto indica que el dueño es comprimido? (si reanudamos con otra opción, manda lo del manifiesto)
         Dim comprMode As String = If(compress, "GZIP", "NONE")
         If File.Exists(manifestPath) Then
             For Each line In ReadAllLinesWithRetry(manifestPath, Encoding.UTF8, ct)
